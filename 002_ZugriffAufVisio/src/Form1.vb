@@ -40,10 +40,10 @@ Public Class Form1
                 Exit Sub
             End If
 
-            ' Folder part up to the last backslash, e.g. "C:\Pläne\a.vsd" gives "C:\Pläne";
+            ' Folder part up to the last directory separator, e.g. "C:\Pläne\a.vsd" gives "C:\Pläne";
             ' VisioExport.txt there is overwritten on every run.
             Dim strOrdnerpfad As String = Dateiname.Substring(0, _
-                                            Dateiname.LastIndexOf("\"))
+                                            Dateiname.LastIndexOf(IO.Path.DirectorySeparatorChar))
             ' Und hier legen wir eine Datei an.
             ' die Klasse StreamWriter kann automatisch löschen,
             ' wenn sie schon vorhanden ist.
@@ -70,7 +70,7 @@ Public Class Form1
                         If vsoForm.SectionExists(243, 0) = True Then
                             For intAktuelleZeile = 0 To vsoForm.RowCount(243) - 1
 
-                                oStrSchreiber.Write _
+                                oStrSchreiber.WriteLine _
                                     (vsoForm.Section(243).Row _
                                     (intAktuelleZeile).Cell(2).Formula & ": " _
                                     & vsoForm.Section(243).Row _
