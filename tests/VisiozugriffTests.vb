@@ -1,14 +1,6 @@
 Imports ZugriffAufVisio
 
 Public Class VisiozugriffTests
-    Private Shared Function Ablegen(ByVal zeichnung As String) As String
-        Dim strOrdner As String = IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)
-        IO.Directory.CreateDirectory(strOrdner)
-        Dim strDatei As String = IO.Path.Combine(strOrdner, "Plan.vsd")
-        IO.File.WriteAllText(strDatei, zeichnung)
-        Return strDatei
-    End Function
-
     ''' <summary>
     ''' Calls Form1's export on a real form, as its button does once a file is chosen.
     ''' </summary>
