@@ -11,8 +11,8 @@ Public Class VisiozugriffTests
         End Using
     End Function
 
-    Private Shared Function Export(ByVal strDatei As String) As String
-        Return IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetDirectoryName(strDatei), "VisioExport.txt"))
+    Private Shared Function Export(ByVal strDatei As String) As String()
+        Return IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetDirectoryName(strDatei), "VisioExport.txt"))
     End Function
 
     <Fact>
@@ -34,8 +34,7 @@ Public Class VisiozugriffTests
             </VisioDocument>.ToString)
 
         Assert.Equal({"|Der Datenexport verlief erfolgreich."}, Exportieren(strDatei))
-        Assert.Equal("Raum: A101" & vbCrLf & "Fläche: 20" & vbCrLf & "Raum: B201" & vbCrLf,
-                     Export(strDatei).Replace(vbLf, vbCrLf))
+        Assert.Equal({"Raum: A101", "Fläche: 20", "Raum: B201"}, Export(strDatei))
     End Sub
 
     <Fact>
@@ -44,7 +43,7 @@ Public Class VisiozugriffTests
             <VisioDocument><Pages><Page><Shapes><Shape/></Shapes></Page></Pages></VisioDocument>.ToString)
 
         Assert.Equal({"|Der Datenexport verlief erfolgreich."}, Exportieren(strDatei))
-        Assert.Equal("Es wurden keine benutzerdefinierten Eigenschaften gefunden.", Export(strDatei))
+        Assert.Equal({"Es wurden keine benutzerdefinierten Eigenschaften gefunden."}, Export(strDatei))
     End Sub
 
     <Fact>
