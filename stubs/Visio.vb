@@ -176,7 +176,7 @@ Namespace Microsoft.Office.Interop.Visio
         ''' Keeps the sink for the event code; its VisEventProc gets every such event.
         ''' </summary>
         Public Function AddAdvise(ByVal eventCode As Short, ByVal sink As Object, ByVal iid As String, ByVal targetArgs As String) As [Event]
-            Dim vsoEvent As New [Event] With {.EventCode = eventCode, .Sink = sink, .ID = Count + 1}
+            Dim vsoEvent As New [Event] With {.EventCode = eventCode, .Sink = sink, .ID = Count + 1, .List = Me}
             Add(vsoEvent)
             Return vsoEvent
         End Function
@@ -186,6 +186,14 @@ Namespace Microsoft.Office.Interop.Visio
         Friend EventCode As Short
         Friend Sink As Object
         Friend ID As Integer
+        Friend List As EventList
+
+        ''' <summary>
+        ''' Ends the advise: the sink gets no further events.
+        ''' </summary>
+        Public Sub Delete()
+            List.Remove(Me)
+        End Sub
     End Class
 
     ''' <summary>

@@ -10,6 +10,8 @@ Public Class Connect
 
     Private WithEvents visioApplication As Visio.Application = Nothing
     Private addInInstance As Object
+    ' The marker event advise, deleted again in OnDisconnection.
+    Private vsoEvent As Visio.Event = Nothing
 
 #Region "IDTExtensibility2 Members"
     Public Sub OnBeginShutdown(ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnBeginShutdown
@@ -25,12 +27,15 @@ Public Class Connect
     End Sub
 
     Public Sub OnDisconnection(ByVal RemoveMode As Extensibility.ext_DisconnectMode, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnDisconnection
-
+        If Not Me.vsoEvent Is Nothing Then
+            Me.vsoEvent.Delete()
+            Me.vsoEvent = Nothing
+        End If
+        Me.visioApplication = Nothing
     End Sub
 
     Public Sub OnConnection(ByVal application As Object, ByVal connectMode As Extensibility.ext_ConnectMode, ByVal addInInst As Object, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnConnection
         Dim eventSink As EventSink = Nothing
-        Dim vsoEvent As Visio.Event = Nothing
         Dim vsoEvents As Visio.EventList = Nothing
         Try
             If Not application Is Nothing Then
