@@ -51,7 +51,7 @@ Public Class Connect
                 vsoEvent = vsoEvents.AddAdvise(CShort(Visio.VisEventCodes.visEvtApp + Visio.VisEventCodes.visEvtMarker), eventSink, "", "")
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ex.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -71,7 +71,7 @@ Public Class Connect
                 End If
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ex.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -92,7 +92,7 @@ Public Class EventSink
                 Me.visioApplication = application
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ex.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class EventSink
                     End If
             End Select
         Catch com As COMException
-            MessageBox.Show(com.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(com.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
         Return oReturnValue
     End Function
@@ -161,7 +161,7 @@ Public Class EventSink
                 End Select
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ex.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -179,7 +179,7 @@ Public Class Toolbar
                 Me.visioApplication = application
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ex.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -248,7 +248,7 @@ Public Class Toolbar
                 vsoToolbar.UpdateUI()
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ex.Message, "FaciPlan Professional", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
