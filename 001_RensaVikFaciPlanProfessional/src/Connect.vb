@@ -254,18 +254,18 @@ Public Class Toolbar
 
     Public Function GetAction(ByVal sArgument As String, ByVal sDocument As String) As String
         Dim sApplicationName As String = "FaciPlan"
-        Dim sFileSeparator As String = "/"
+        Dim sFieldSeparator As String = "/"
 
         Dim sSolution As String = "SOLUTION="
         Dim sHandler As String = "HANDLER="
         Dim sEvent As String = "EVENT="
         Dim sDocumentID As String = "DOCUMENT="
 
-        Dim sEvenType As String = "MenuBar"
+        Dim sEventType As String = "MenuBar"
 
         ' For sArgument "MyButton_Pressed" and sDocument "Drawing1" this returns
         ' "/SOLUTION=FaciPlan/HANDLER=MenuBar/EVENT=MyButton_Pressed/DOCUMENT=Drawing1/". The
         ' trailing "/" after each value is what EventHandler relies on to cut fields.
-        Return sFileSeparator + sSolution + sApplicationName + sFileSeparator + sHandler + sEvenType + sFileSeparator + sEvent + sArgument + sFileSeparator + sDocumentID + sDocument + sFileSeparator
+        Return sFieldSeparator + sSolution + sApplicationName + sFieldSeparator + sHandler + sEventType + sFieldSeparator + sEvent + sArgument + sFieldSeparator + sDocumentID + sDocument + sFieldSeparator
     End Function
 End Class
